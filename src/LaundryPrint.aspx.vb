@@ -856,14 +856,14 @@ Partial Class Laundry_LaundryPrint
                             StringBuilder.AppendLine("<tr>")
 
                             StringBuilder.AppendLine("<td style='width:10%;text-align:left'>" & SlNo & "</td>")
-                            StringBuilder.AppendLine("<td style='width:50%;text-align:left'>" & DataToLoad(i)("ITEMNAME") & "</td>")
-                            If DataToLoad(i)("ITEM_TYPE") = "1" Then
+                            StringBuilder.AppendLine("<td style='width:50%;text-align:left'>" & DataToLoad.Rows(i)("ITEMNAME") & "</td>")
+                            If DataToLoad.Rows(i)("ITEM_TYPE") = "1" Then
                                 StringBuilder.AppendLine("<td style='width:20%;text-align:left'>Uniform</td>")
                             Else
                                 StringBuilder.AppendLine("<td style='width:20%;text-align:left'>Others</td>")
                             End If
 
-                            StringBuilder.AppendLine("<td style='width:20%;text-align:right'>" & Convert.ToInt32(DataToLoad(i)("LLN_STOCK")) & "</td>")
+                            StringBuilder.AppendLine("<td style='width:20%;text-align:right'>" & Convert.ToInt32(DataToLoad.Rows(i)("LLN_STOCK")) & "</td>")
                             StringBuilder.AppendLine("</tr>")
 
                         Next i
