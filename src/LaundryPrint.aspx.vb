@@ -322,15 +322,7 @@ Partial Class Laundry_LaundryPrint
                             Else
                                 If Not IsNothing(ReturnedItem) Then
                                     Bal = CType(ReturnedItem("Issued"), Double) - CType(ReturnedItem("Return"), Double)
-                                    Dim row = OpeningStock.NewRow()
-                                    row("SlNo") = ""
-                                    row("ItemName") = ReturnedItem("itemName")
-                                    row("item_code") = ReturnedItem("item_code")
-                                    row("Issued") = ReturnedItem("Issued")
-                                    row("Return") = ReturnedItem("Issued")
-
-                                    row("Balance") = Bal
-                                    OpeningStock.Rows.Add(row)
+                                    IssuedItem("Balance") = Bal
                                 End If
 
                             End If
