@@ -67,8 +67,9 @@ Public Class LaundryPrintTests
 
     <Fact>
     Public Sub DressMakingRequest()
-        Assert.Contains("Reference Date 05/12/2026 Doc# 1 Tailor Name Stitch Well Remarks Urgent", Print("DoctrNo=1"))
-        Assert.Contains("1 Nurse Gown 2.50 3 45.00", Print("DoctrNo=1"))
+        Dim Text As String = Print("DoctrNo=1")
+        Assert.Contains("Reference Date 05/12/2026 Doc# 1 Tailor Name Stitch Well Remarks Urgent", Text)
+        Assert.Contains("1 Nurse Gown 2.50 3 45.00", Text)
         Assert.DoesNotContain("Item Name", Print("DoctrNo=99"))
     End Sub
 
