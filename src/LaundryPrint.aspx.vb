@@ -93,7 +93,7 @@ Partial Class Laundry_LaundryPrint
                         StringBuilder.AppendLine("<td>" & RefDtSet.Rows(0)("OUTLETNAME").ToString() & "</td>")
                         StringBuilder.AppendLine("<td>Trans Type</td>")
                         StringBuilder.AppendLine("<td>" & IIf(RecDtSet.Rows(0)("IRC_TRANSTYPE") = "I", "Issue", "Return") & "</td></tr>")
-                        StringBuilder.AppendLine("<tr><td>Remarks</td><td style='white-space: normal; word-break: break-word;'>" & IIf(Not IsDBNull(RefDtSet.Rows(0)("IRC_REMARKS")), RefDtSet.Rows(0)("IRC_REMARKS"), "") & "</td></tr></table>")
+                        StringBuilder.AppendLine("<tr><td>Remarks</td><td style='white-space: normal; word-break: break-word;'>" & HttpUtility.HtmlEncode(IIf(Not IsDBNull(RefDtSet.Rows(0)("IRC_REMARKS")), RefDtSet.Rows(0)("IRC_REMARKS"), "")) & "</td></tr></table>")
                         strScript = strScript.Replace("[Header]", StringBuilder.ToString())
                         StringBuilder.Clear()
                     End If
@@ -115,7 +115,7 @@ Partial Class Laundry_LaundryPrint
                             StringBuilder.AppendLine("<td  style='text-align: left;'>" & r("IRN_LIST_SERIAL") & "</td>")
                             StringBuilder.AppendLine("<td  style='text-align: left;'>" & r("ItemName") & "</td>")
                             StringBuilder.AppendLine("<td  style='text-align: right;'>" & r("Quantity") & "</td>")
-                            StringBuilder.AppendLine("<td  style='text-align: left;white-space: normal;word-break: break-word;'> " & r("Remarks") & "</td>")
+                            StringBuilder.AppendLine("<td  style='text-align: left;white-space: normal;word-break: break-word;'> " & HttpUtility.HtmlEncode(r("Remarks").ToString()) & "</td>")
                             TotalQty = TotalQty + CType(r("Quantity"), Integer)
                             StringBuilder.AppendLine("</tr>")
                         Next
@@ -336,7 +336,7 @@ Partial Class Laundry_LaundryPrint
                                 row("ItemName") = ReturnedItem("itemName")
                                 row("item_code") = ReturnedItem("item_code")
                                 row("Issued") = ReturnedItem("Issued")
-                                row("Return") = ReturnedItem("Issued")
+                                row("Return") = ReturnedItem("Return")
                                 row("Balance") = Bal
                                 OpeningStock.Rows.Add(row)
                             End If
@@ -419,7 +419,7 @@ Partial Class Laundry_LaundryPrint
                         StringBuilder.AppendLine("<tr><td>Tailor Name</td>")
                         StringBuilder.AppendLine("<td colspan='3'>" & hdDtSet.Rows(0)("TAILORNAME") & "</td></tr>")
 
-                        StringBuilder.AppendLine("<tr><td>Remarks</td><td colspan='3'>" & IIf(Not IsDBNull(hdDtSet.Rows(0)("DMRC_REMARKS")), hdDtSet.Rows(0)("DMRC_REMARKS"), "") & "</td></tr></table>")
+                        StringBuilder.AppendLine("<tr><td>Remarks</td><td colspan='3'>" & HttpUtility.HtmlEncode(IIf(Not IsDBNull(hdDtSet.Rows(0)("DMRC_REMARKS")), hdDtSet.Rows(0)("DMRC_REMARKS"), "")) & "</td></tr></table>")
                         strScript = strScript.Replace("[Header]", StringBuilder.ToString())
                         StringBuilder.Clear()
                     End If
@@ -511,7 +511,7 @@ Partial Class Laundry_LaundryPrint
                         StringBuilder.AppendLine("<tr><td>Vendor Name</td>")
                         StringBuilder.AppendLine("<td colspan='2'>" & hdDtSet.Rows(0)("VENDORNAME") & "</td></tr>")
 
-                        StringBuilder.AppendLine("<tr><td>Remarks</td><td>" & IIf(Not IsDBNull(hdDtSet.Rows(0)("UIRVC_REMARKS")), hdDtSet.Rows(0)("UIRVC_REMARKS"), "") & "</td></tr>")
+                        StringBuilder.AppendLine("<tr><td>Remarks</td><td>" & HttpUtility.HtmlEncode(IIf(Not IsDBNull(hdDtSet.Rows(0)("UIRVC_REMARKS")), hdDtSet.Rows(0)("UIRVC_REMARKS"), "")) & "</td></tr></table>")
                         strScript = strScript.Replace("[Header]", StringBuilder.ToString())
                         StringBuilder.Clear()
                     End If

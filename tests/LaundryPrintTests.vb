@@ -34,8 +34,8 @@ Public Class LaundryPrintTests
     Public Sub IssueReturnDocumentOfTheHospital()
         Dim Text As String = Print("DocNo=1")
         Assert.Contains("City Hospital 1 Main Road", Text)
-        Assert.Contains("Reference Date 01/12/2026 Doc# 1 Nursing station Ward Alpha Trans Type Issue Remarks Morning round", Text)
-        Assert.Contains("1 Bed Sheet 5 Washed 2 Nurse Gown 2 Total Qty : 7", Text)
+        Assert.Contains("Reference Date 01/12/2026 Doc# 1 Nursing station Ward Alpha Trans Type Issue Remarks Morning &amp; night round", Text)
+        Assert.Contains("1 Bed Sheet 5 Washed &amp; ironed 2 Nurse Gown 2 Total Qty : 7", Text)
         Dim OtherHospitals As String = Print("DocNo=2")
         Assert.DoesNotContain("Item Name", OtherHospitals)
         Assert.Contains("Hill Hospital", Print("DocNo=2", "H2"))
@@ -68,7 +68,7 @@ Public Class LaundryPrintTests
     <Fact>
     Public Sub DressMakingRequest()
         Dim Text As String = Print("DoctrNo=1")
-        Assert.Contains("Reference Date 05/12/2026 Doc# 1 Tailor Name Stitch Well Remarks Urgent", Text)
+        Assert.Contains("Reference Date 05/12/2026 Doc# 1 Tailor Name Stitch Well Remarks Urgent &amp; short", Text)
         Assert.Contains("1 Nurse Gown 2.50 3 45.00", Text)
         Assert.DoesNotContain("Item Name", Print("DoctrNo=99"))
     End Sub
@@ -76,7 +76,7 @@ Public Class LaundryPrintTests
     <Fact>
     Public Sub UniformIssueReturnWithAVendor()
         Dim Text As String = Print("UniformDoctrNo=3&TransType=I")
-        Assert.Contains("Reference Date 02/12/2026 Doc# 3 Vendor Name Clean Co Remarks Weekly wash", Text)
+        Assert.Contains("Reference Date 02/12/2026 Doc# 3 Vendor Name Clean Co Remarks Weekly wash &amp; iron", Text)
         Assert.Contains("Issued Quantity Wash Rate Ironing Rate Wash Amount Iron Amount Total Amount 1 Nurse Gown 4 1.50 0.50 6.00 2.00 8.00 2 Bed Sheet 3 2.00 1.00 6.00 3.00 9.00", Text)
         Assert.Contains("Returned Quantity Wash Rate Ironing Rate Wash Amount Iron Amount Total Amount 1 Nurse Gown 1 1.50 0.50 1.50 0.50 2.00", Print("UniformDoctrNo=4&TransType=R"))
         Dim IssueAskedAsReturn As String = Print("UniformDoctrNo=3&TransType=R")
