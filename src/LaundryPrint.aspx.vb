@@ -64,7 +64,7 @@ Partial Class Laundry_LaundryPrint
             objGenFun.HospitalInformation(strScript, "")
 
             If IsNothing(Request("DocNo")) = False AndAlso Request("DocNo").Trim.Length > 0 Then
-                Dim oClaimBLL As New LaundryBLL
+                Dim oLaundryBLL As New LaundryBLL
                 Dim RefDtSet As New DataTable
                 Dim RecDtSet As New DataTable
 
@@ -395,7 +395,7 @@ Partial Class Laundry_LaundryPrint
 
 
             If IsNothing(Request("DoctrNo")) = False AndAlso Request("DoctrNo").Trim.Length > 0 Then
-                Dim oClaimBLL As New LaundryBLL
+                Dim oLaundryBLL As New LaundryBLL
                 Dim hdDtSet As New DataTable
                 Dim dtDtSet As New DataTable
 
@@ -404,8 +404,8 @@ Partial Class Laundry_LaundryPrint
 
                     strScript = strScript.Replace("[Heading]", "Dress Making Requests to Tailor")
 
-                    hdDtSet = oClaimBLL.GetHeaderSearchResult(Val(Request("DoctrNo")), "DressMakingRequestTailorHDR")
-                    dtDtSet = oClaimBLL.GetDtlsSearchResult(Val(Request("DoctrNo")), "DressMakingRequestTailorHDR", Date.MinValue, Date.MinValue)
+                    hdDtSet = oLaundryBLL.GetHeaderSearchResult(Val(Request("DoctrNo")), "DressMakingRequestTailorHDR")
+                    dtDtSet = oLaundryBLL.GetDtlsSearchResult(Val(Request("DoctrNo")), "DressMakingRequestTailorHDR", Date.MinValue, Date.MinValue)
 
 
                     strScript = strScript.Replace("[CurDate]", Format(Date.Now, "dd/MM/yyyy"))
@@ -485,7 +485,7 @@ Partial Class Laundry_LaundryPrint
 
 
             If IsNothing(UniformDoctrNo) = False AndAlso UniformDoctrNo.Trim.Length > 0 Then
-                Dim oClaimBLL As New LaundryBLL
+                Dim oLaundryBLL As New LaundryBLL
                 Dim hdDtSet As New DataTable
                 Dim dtDtSet As New DataTable
                 Dim orderdata As New DataTable
@@ -495,8 +495,8 @@ Partial Class Laundry_LaundryPrint
 
                     strScript = strScript.Replace("[Heading]", "Uniform Issue Reciepts from Vendor")
 
-                    hdDtSet = oClaimBLL.GetHeaderSearchResult(UniformDoctrNo, "UniformIssueReturnVendorHDR")
-                    dtDtSet = oClaimBLL.GetDtlsSearchResult(UniformDoctrNo, "UniformIssueReturnVendorHDR", Date.MinValue, Date.MinValue)
+                    hdDtSet = oLaundryBLL.GetHeaderSearchResult(UniformDoctrNo, "UniformIssueReturnVendorHDR")
+                    dtDtSet = oLaundryBLL.GetDtlsSearchResult(UniformDoctrNo, "UniformIssueReturnVendorHDR", Date.MinValue, Date.MinValue)
 
 
 
