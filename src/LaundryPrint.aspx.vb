@@ -144,7 +144,6 @@ Partial Class Laundry_LaundryPrint
         Dim strScript As String = ""
         Dim DatFrom As Date
         Dim DatTo As Date
-        Dim DatFrom2 As Date
 
         Dim objPreAssBLL As New PAssessmentBLL
         Dim objPreAssDto As New PAssessmentDto
@@ -170,7 +169,6 @@ Partial Class Laundry_LaundryPrint
                 objGenFun.RunScript(Me, "ShowError('Error','Error On From Date ')", False)
                 Return
             End If
-            DatFrom2 = DatFrom
 
             If Not objGenFun.ConvertToDate(Request("Date2"), DatTo, "dd/MM/yyyy") Then
 
@@ -179,7 +177,7 @@ Partial Class Laundry_LaundryPrint
                 Return
             End If
 
-            Stock = oLaundryBLL.GetVenderOpenStock(Request("VCode"), DatFrom2)
+            Stock = oLaundryBLL.GetVenderOpenStock(Request("VCode"), DatFrom)
             If Not IsNothing(Stock) AndAlso Stock.Rows.Count > 0 Then
 
                 StringBuilder.AppendLine("<div><label style='    color: blue;    font-weight: bold;    font-size: 15px;'>Vendor :</label><label>" & HttpUtility.HtmlEncode(Request("VName")) & "</label></div>")
